@@ -40,7 +40,7 @@ MONO_IOMAP=all fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.
 fastcgi=$!
 nginx -c "$root/nginx.conf" -p "$root/"
 for _ in $(seq 60); do
-    curl -s -o /dev/null http://127.0.0.1:8080/Admithistoryphycexamtreatmentplan.aspx && break
+    curl -sf -o /dev/null http://127.0.0.1:8080/Html/HistoryExamnAndTreatPlan.html && break
     sleep 1
 done
 echo "Serving http://127.0.0.1:8080/Admithistoryphycexamtreatmentplan.aspx"

@@ -25,7 +25,7 @@ Public Class NS_AdmitHistoryPhycExamTreatmentPlan
                 End If
             Else
                 dtPatientInfo = objInpatient.GetInPatientInfo(Request.QueryString("IpNo").ToString())
-                strContent = strContent.Replace("[IPNO]", Request.QueryString("IpNo").ToString())
+                strContent = strContent.Replace("[IPNO]", Server.HtmlEncode(Request.QueryString("IpNo").ToString()))
             End If
             If (dtPatientInfo.Rows.Count > 0) Then
                 If Not IsDBNull(dtPatientInfo.Rows(0).Item("PatientName")) Then
@@ -55,7 +55,9 @@ Public Class NS_AdmitHistoryPhycExamTreatmentPlan
                     strContent = strContent.Replace("[DATE]", "")
                 End If
             End If
-            dtHistory = objInpatient.GetPatient_AdmissionTreatmentSummary(Request("PT_NO"), CType(dtPatientInfo.Rows(0).Item("AdmitDate"), Date), "")
+            If dtPatientInfo.Rows.Count > 0 AndAlso Not IsDBNull(dtPatientInfo.Rows(0).Item("AdmitDate")) Then
+                dtHistory = objInpatient.GetPatient_AdmissionTreatmentSummary(Request("PT_NO"), CType(dtPatientInfo.Rows(0).Item("AdmitDate"), Date), "")
+            End If
             If (dtHistory.Rows.Count > 0) Then
                 Dim PresentingComplaints As String = ""
                 If Not IsDBNull(dtHistory.Rows(0).Item("Complaints")) Then

@@ -49,6 +49,8 @@ Public Class PageTests
         For Each expected In {"IP No: TIP1", "Age: 34", "Presenting complaints: Cough<", "History: <", "BP: <", "Isolation:<", "Diet:<", "Rs.<", "Doctor: Dr. Old"}
             Assert.Contains(expected, report)
         Next
+        ' An IP number without an admission still shows the form, with the number as text.
+        Assert.Contains("IP No: T&amp;9<", Preview("?IpNo=T%269&Pt_No=TPT1"))
     End Sub
 
     <Fact>

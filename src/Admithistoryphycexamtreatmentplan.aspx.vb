@@ -12,8 +12,8 @@ Public Class NS_AdmitHistoryPhycExamTreatmentPlan
         Dim dtPatientAdmission As New DataTable
         Try
             Dim strContent As String = ""
-            Dim directiryPath As String = Server.MapPath("~") & "\Html\"
-            Dim objFile As New System.IO.FileInfo(directiryPath & "HistoryExamnAndTreatPlan.html")
+            Dim directoryPath As String = Server.MapPath("~") & "\Html\"
+            Dim objFile As New System.IO.FileInfo(directoryPath & "HistoryExamnAndTreatPlan.html")
             Dim sr As System.IO.StreamReader = objFile.OpenText()
             strContent = Server.HtmlDecode(sr.ReadToEnd())
             sr.Close()

@@ -51,12 +51,10 @@ Public Class NS_AdmitHistoryPhycExamTreatmentPlan
                 If Not IsDBNull(dtPatientInfo.Rows(0).Item("AdmitDate")) Then
                     Dim AdmitDate As Date = CType(dtPatientInfo.Rows(0).Item("AdmitDate"), Date)
                     strContent = strContent.Replace("[DATE]", AdmitDate.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
+                    dtHistory = objInpatient.GetPatient_AdmissionTreatmentSummary(Request("PT_NO"), AdmitDate, "")
                 Else
                     strContent = strContent.Replace("[DATE]", "")
                 End If
-            End If
-            If dtPatientInfo.Rows.Count > 0 AndAlso Not IsDBNull(dtPatientInfo.Rows(0).Item("AdmitDate")) Then
-                dtHistory = objInpatient.GetPatient_AdmissionTreatmentSummary(Request("PT_NO"), CType(dtPatientInfo.Rows(0).Item("AdmitDate"), Date), "")
             End If
             If (dtHistory.Rows.Count > 0) Then
                 Dim PresentingComplaints As String = ""
